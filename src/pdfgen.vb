@@ -89,7 +89,7 @@ Public Class pdfgen
                 ' Setting it after assignment still applies, because doc.Footer holds this same
                 ' object.
                 footer.Border = 1
-                footer.BackgroundColor = Color.LIGHT_GRAY
+                footer.BackgroundColor = BaseColor.LightGray
 
                 Dim fnt1 As Font = FontFactory.GetFont("Courier", 6, Font.NORMAL)
                 ' The False argument leaves the header without a page number. Header and footer
@@ -98,7 +98,7 @@ Public Class pdfgen
                 doc.Header = header
                 ' Border 2 is the bottom edge, drawing a line under the header.
                 header.Border = 2
-                header.BackgroundColor = Color.GRAY
+                header.BackgroundColor = BaseColor.Gray
 
                 doc.Open()
 
