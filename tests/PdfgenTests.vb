@@ -63,7 +63,8 @@ Public Class PdfgenTests
     <Fact>
     Public Sub TablesSection()
         Report(sample)
-        Dim customer As String = Pages()(1)
+        Dim all As String() = Pages()
+        Dim customer As String = all(1)
         Assert.Contains("(Tables)Tj", customer)
         Assert.Contains("(1 . Customer)Tj", customer)
         Assert.Contains("( , Created on :2026-01-10)Tj", customer)
@@ -76,7 +77,7 @@ Public Class PdfgenTests
         Assert.Equal(Column(customer, "Sort Order"), Column(customer, "ASC"))
         Assert.Equal(Column(customer, "Grantee"), Column(customer, "sales"))
         Assert.Equal(Column(customer, "Privilege"), Column(customer, "SELECT"))
-        Dim orders As String = Pages()(2)
+        Dim orders As String = all(2)
         Assert.Contains("(2 . Orders)Tj", orders)
         Assert.Contains("(Foreign Keys)Tj", orders)
         Assert.Equal(Column(orders, "Update Rule"), Column(orders, "CASCADE"))
