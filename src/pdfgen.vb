@@ -61,6 +61,7 @@ Public Class pdfgen
         Dim node As XmlNode
         Dim nodeList As XmlNodeList
         Dim cOutput As Integer
+        Dim stream As FileStream = Nothing
         If key Is Nothing Then
             MessageBox.Show("PDF is not installed in this machine, please install and try this option")
         Else
@@ -68,7 +69,8 @@ Public Class pdfgen
                 Dim doc As New Document()
                 ' FileMode.Create truncates an existing file. The writer must be attached before
                 ' doc.Open so that content goes into this stream.
-                PdfWriter.GetInstance(doc, New FileStream(fileName, FileMode.Create))
+                stream = New FileStream(fileName, FileMode.Create)
+                PdfWriter.GetInstance(doc, stream)
                 Dim xmlDoc As XmlDocument = New XmlDocument()
                 ' Malformed XML throws here and is reported by the catch below.
                 xmlDoc.LoadXml(scontentval)
@@ -132,9 +134,8 @@ Public Class pdfgen
                 ' Tables start on a fresh page after the summary block.
                 doc.NewPage()
                 cOutput = nodeList.Count
-                ' The heading appears only for two or more tables, so a database with a single
-                ' table gets no "Tables" heading.
-                If cOutput > 1 Then
+                ' As with views and stored procedures, the heading appears whenever there is a table.
+                If cOutput > 0 Then
                     doc.Add(New Paragraph("Tables" & vbLf, FontFactory.GetFont("Helvetica", 12, Font.NORMAL)))
                 End If
                 Dim tableloop As Integer = 0
@@ -650,7 +651,9 @@ Public Class pdfgen
 
             Catch ex As Exception
                 ' Shows the full exception text, including the stack trace. Any failure, even when
-                ' opening the finished file, ends up here.
+                ' opening the finished file, ends up here. The stream is closed first, so that a
+                ' failed run leaves no file locked.
+                If Not stream Is Nothing Then stream.Close()
                 MessageBox.Show(ex.ToString)
             End Try
         End If

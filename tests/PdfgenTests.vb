@@ -136,6 +136,8 @@ Public Class PdfgenTests
     Public Sub FailureIsReportedInMessageBox()
         Assert.StartsWith("System.Xml.XmlException", Assert.Single(Report("<DATABASE Name=")))
         Assert.Equal(0, New FileInfo(pdfPath).Length)
+        ' The failed run must not keep the file open.
+        File.Open(pdfPath, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
     End Sub
 
     <Fact>
@@ -150,7 +152,7 @@ Public Class PdfgenTests
         Dim all As String = String.Join("", Pages())
         Assert.Contains("(1 . T)Tj", all)
         Assert.Contains("(1. P)Tj", all)
-        For Each heading As String In {"(Server Name", "(Tables)", "(Indexes)", "(Foreign Keys)", "(Privileges)", "(Dependencies)"}
+        For Each heading As String In {"(Server Name", "(Indexes)", "(Foreign Keys)", "(Privileges)", "(Dependencies)"}
             Assert.DoesNotContain(heading, all)
         Next
     End Sub
