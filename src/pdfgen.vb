@@ -160,10 +160,9 @@ Public Class pdfgen
                     ' Without a leading slash the path is evaluated from the document node, which
                     ' selects the same elements as the absolute form.
                     nodeListm = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/COLUMN")
-                    ' Subtracting 1 from a string relies on VB's implicit conversion, so this
-                    ' compiles only with Option Strict Off. For 4 columns the row argument becomes
-                    ' 3.
-                    table = New Table(9, CStr(nodeListm.Count.ToString) - 1)
+                    ' The row argument is one less than the number of COLUMN elements: for 4
+                    ' columns it is 3.
+                    table = New Table(9, nodeListm.Count - 1)
                     ' Width is a percentage of the page width available between the margins.
                     table.Width = 90
                     table.Cellpadding = 1
@@ -272,7 +271,7 @@ Public Class pdfgen
                         doc.Add(New Phrase(" " & tableloop3 & " ." + data, FontFactory.GetFont("Helvetica", 8, Font.BOLD)))
 
                         ' Two columns: an attribute label and its value.
-                        table3 = New Table(2, CStr(nodeListm3.Count.ToString) - 1)
+                        table3 = New Table(2, nodeListm3.Count - 1)
                         table3.Padding = 1
                         table3.Spacing = 1
                         table3.Width = 40
@@ -327,11 +326,10 @@ Public Class pdfgen
                         ' TABLE.
                         nodeInside4 = xmlDoc.SelectSingleNode("/DATABASE/TABLE[" & tableloop & "]/INDEX[" & tableloop3 & "]/COLUMN")
                         nodeListm4 = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/INDEX[" & tableloop3 & "]/COLUMN")
-                        table4 = New Table(2, CStr(nodeListm4.Count.ToString) - 1)
-                        ' String-to-number comparison again relies on Option Strict Off. With no
-                        ' index columns, the heading and header row are skipped, but the empty
-                        ' table is still added.
-                        If CStr(nodeListm4.Count.ToString) > 0 Then
+                        table4 = New Table(2, nodeListm4.Count - 1)
+                        ' With no index columns, the heading and header row are skipped, but the
+                        ' empty table is still added.
+                        If nodeListm4.Count > 0 Then
                             doc.Add(New Paragraph("Columns" & vbLf, FontFactory.GetFont("Helvetica", 8, Font.BOLD)))
                             table4.AddCell(New Phrase("Column Name", FontFactory.GetFont("Helvetica", 7, Font.NORMAL)))
                             table4.AddCell(New Phrase("Sort Order", FontFactory.GetFont("Helvetica", 7, Font.NORMAL)))
@@ -362,14 +360,14 @@ Public Class pdfgen
 
                     ' Seven columns. Header order and per-row cell order below must match: Name,
                     ' PK table, FK table, FK column, update rule, delete rule, PK column.
-                    table2 = New Table(7, CStr(nodeList2.Count.ToString) - 1)
+                    table2 = New Table(7, nodeList2.Count - 1)
                     table2.Width = 60
                     table2.Border = 1
                     table2.BorderWidthTop = 0
                     table2.Cellpadding = 1
                     table2.Cellspacing = 1
                     table2.Alignment = Element.ALIGN_LEFT
-                    If CStr(nodeList2.Count.ToString) > 0 Then
+                    If nodeList2.Count > 0 Then
                         doc.Add(New Paragraph("Foreign Keys", FontFactory.GetFont("Helvetica", 7, Font.BOLD)))
                         table2.Padding = 1
                         table2.Spacing = 1
@@ -437,10 +435,10 @@ Public Class pdfgen
                     ' this matches PRIVILEGE elements.
                     nodeList5 = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/PRIVILEGE ")
 
-                    table5 = New Table(3, CStr(nodeList5.Count.ToString) - 1)
+                    table5 = New Table(3, nodeList5.Count - 1)
                     ' Formatting and header cells are applied only when privileges exist. For a
                     ' table without privileges, an unformatted empty table is added.
-                    If CStr(nodeList5.Count.ToString) > 0 Then
+                    If nodeList5.Count > 0 Then
                         doc.Add(New Paragraph("Privileges", FontFactory.GetFont("Helvetica", 7, Font.BOLD)))
                         table5.Padding = 1
                         table5.Spacing = 1
@@ -517,9 +515,9 @@ Public Class pdfgen
                     ' VIEW list the table and column it depends on.
                     nodeList6 = xmlDoc.SelectNodes("DATABASE/VIEW[" & viewloopcount & "]/COLUMN ")
 
-                    table6 = New Table(2, CStr(nodeList6.Count.ToString) - 1)
+                    table6 = New Table(2, nodeList6.Count - 1)
 
-                    If CStr(nodeList6.Count.ToString) > 0 Then
+                    If nodeList6.Count > 0 Then
                         doc.Add(New Paragraph("Dependencies", FontFactory.GetFont("Helvetica", 8, Font.NORMAL)))
                         table6.Padding = 1
                         table6.Spacing = 1
@@ -585,8 +583,8 @@ Public Class pdfgen
 
                     ' Five columns. Header order must match the cell order in the loop below:
                     ' Name, Type, Updated, Selected, Column.
-                    table7 = New Table(5, CStr(nodeList7.Count.ToString) - 1)
-                    If CStr(nodeList7.Count.ToString) > 0 Then
+                    table7 = New Table(5, nodeList7.Count - 1)
+                    If nodeList7.Count > 0 Then
                         doc.Add(New Paragraph("Dependencies", FontFactory.GetFont("Helvetica", 8, Font.NORMAL)))
                         table7.Padding = 1
                         table7.Spacing = 1
