@@ -87,10 +87,10 @@ Public Class pdfgen
                 ' The True argument makes the footer append the page number after versioninfo.
                 Dim footer As HeaderFooter = New HeaderFooter(New Phrase(versioninfo, fnt), True)
                 doc.Footer = footer
-                ' Border 1 is the top edge, so a line separates the footer from the page body.
+                ' The top border is a line that separates the footer from the page body.
                 ' Setting it after assignment still applies, because doc.Footer holds this same
                 ' object.
-                footer.Border = 1
+                footer.Border = Rectangle.TOP_BORDER
                 footer.BackgroundColor = BaseColor.LightGray
 
                 Dim fnt1 As Font = FontFactory.GetFont("Courier", 6, Font.NORMAL)
@@ -98,8 +98,8 @@ Public Class pdfgen
                 ' are set before doc.Open so that the first page already carries them.
                 Dim header As HeaderFooter = New HeaderFooter(New Phrase(data, fnt1), False)
                 doc.Header = header
-                ' Border 2 is the bottom edge, drawing a line under the header.
-                header.Border = 2
+                ' The bottom border draws a line under the header.
+                header.Border = Rectangle.BOTTOM_BORDER
                 header.BackgroundColor = BaseColor.Gray
 
                 doc.Open()
@@ -167,7 +167,7 @@ Public Class pdfgen
                     table.Width = 90
                     table.Cellpadding = 1
                     table.Cellspacing = 1
-                    table.Border = 1
+                    table.Border = Rectangle.TOP_BORDER
                     table.BorderWidthTop = 0
 
                     table.Alignment = Element.ALIGN_LEFT
@@ -275,7 +275,7 @@ Public Class pdfgen
                         table3.Padding = 1
                         table3.Spacing = 1
                         table3.Width = 40
-                        table3.Border = 1
+                        table3.Border = Rectangle.TOP_BORDER
                         table3.BorderWidthTop = 0
                         table3.Alignment = Element.ALIGN_LEFT
                         Dim w3() As Single = {10, 10}
@@ -341,7 +341,7 @@ Public Class pdfgen
                             table4.Padding = 1
                             table4.Spacing = 1
                             table4.Width = 40
-                            table4.Border = 1
+                            table4.Border = Rectangle.TOP_BORDER
                             table4.BorderWidthTop = 0
                             table4.Alignment = Element.ALIGN_LEFT
                             data = nodeInside4.Attributes.GetNamedItem("Column_Name").Value
@@ -362,7 +362,7 @@ Public Class pdfgen
                     ' PK table, FK table, FK column, update rule, delete rule, PK column.
                     table2 = New Table(7, nodeList2.Count - 1)
                     table2.Width = 60
-                    table2.Border = 1
+                    table2.Border = Rectangle.TOP_BORDER
                     table2.BorderWidthTop = 0
                     table2.Cellpadding = 1
                     table2.Cellspacing = 1
@@ -443,7 +443,7 @@ Public Class pdfgen
                         table5.Padding = 1
                         table5.Spacing = 1
                         table5.Width = 60
-                        table5.Border = 1
+                        table5.Border = Rectangle.TOP_BORDER
                         table5.BorderWidthTop = 0
                         table5.Alignment = Element.ALIGN_LEFT
                         table5.AddCell(New Phrase("Grantee", FontFactory.GetFont("Helvetica", 7, Font.NORMAL)))
@@ -522,7 +522,7 @@ Public Class pdfgen
                         table6.Padding = 1
                         table6.Spacing = 1
                         table6.Alignment = Element.ALIGN_LEFT
-                        table6.Border = 1
+                        table6.Border = Rectangle.TOP_BORDER
                         table6.BorderWidthTop = 0
                         table6.Width = 40
                         table6.AddCell(New Paragraph("Table Name", FontFactory.GetFont("Helvetica", 8, Font.NORMAL)))
@@ -589,7 +589,7 @@ Public Class pdfgen
                         table7.Padding = 1
                         table7.Spacing = 1
                         table7.Alignment = Element.ALIGN_LEFT
-                        table7.Border = 1
+                        table7.Border = Rectangle.TOP_BORDER
                         table7.BorderWidthTop = 0
                         table7.Width = 80
                         table7.AddCell(New Paragraph("Name", FontFactory.GetFont("Helvetica", 8, Font.NORMAL)))
