@@ -156,9 +156,8 @@ Public Class pdfgen
                     doc.Add(New Phrase(CStr(tableloop) + " . " + data, FontFactory.GetFont("Helvetica", 8, Font.NORMAL)))
                     data = node.Attributes.GetNamedItem("Created_On").Value
                     doc.Add(New Phrase(" , Created on :" + data, FontFactory.GetFont("Helvetica", 8, Font.NORMAL)))
-                    nodeInside = xmlDoc.SelectSingleNode("/DATABASE/TABLE[" & tableloop & "]/COLUMN")
-                    ' Without a leading slash the path is evaluated from the document node, which
-                    ' selects the same elements as the absolute form.
+                    ' Without a leading slash the path is evaluated from the document node, so it
+                    ' selects the same elements as "/DATABASE/...".
                     nodeListm = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/COLUMN")
                     ' The row argument is one less than the number of COLUMN elements: for 4
                     ' columns it is 3.
@@ -254,7 +253,6 @@ Public Class pdfgen
                     Dim table3 As Table
                     Dim nodeListm3 As XmlNodeList
                     Dim nodeInside3 As XmlNode
-                    nodeInside3 = xmlDoc.SelectSingleNode("/DATABASE/TABLE[" & tableloop & "]/INDEX")
                     nodeListm3 = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/INDEX")
                     ' The "Indexes" heading appears only when the table has at least one INDEX.
                     If nodeListm3.Count > 0 Then
@@ -324,7 +322,6 @@ Public Class pdfgen
                         ' INDEX[tableloop3] is positional within the current table, so it agrees
                         ' with the loop only while INDEX elements are direct children of that
                         ' TABLE.
-                        nodeInside4 = xmlDoc.SelectSingleNode("/DATABASE/TABLE[" & tableloop & "]/INDEX[" & tableloop3 & "]/COLUMN")
                         nodeListm4 = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/INDEX[" & tableloop3 & "]/COLUMN")
                         table4 = New Table(2, nodeListm4.Count - 1)
                         ' With no index columns, the heading and header row are skipped, but the
@@ -355,7 +352,6 @@ Public Class pdfgen
                     Dim table2 As Table
                     Dim nodeList2 As XmlNodeList
                     Dim nodeInside2 As XmlNode
-                    nodeInside2 = xmlDoc.SelectSingleNode("/DATABASE/TABLE[" & tableloop & "]/FOREIGNKEY")
                     nodeList2 = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/FOREIGNKEY")
 
                     ' Seven columns. Header order and per-row cell order below must match: Name,
@@ -430,7 +426,6 @@ Public Class pdfgen
                     Dim table5 As Table
                     Dim nodeList5 As XmlNodeList
                     Dim nodeInside5 As XmlNode
-                    nodeInside5 = xmlDoc.SelectSingleNode("/DATABASE/TABLE[" & tableloop & "]/PRIVILEGE ")
                     ' XPath allows whitespace between tokens, so the trailing space is ignored and
                     ' this matches PRIVILEGE elements.
                     nodeList5 = xmlDoc.SelectNodes("DATABASE/TABLE[" & tableloop & "]/PRIVILEGE ")
@@ -498,7 +493,6 @@ Public Class pdfgen
                     Dim NodeListSQLscript As XmlNodeList
                     Dim SQLscriptnode As XmlNode
 
-                    SQLscriptnode = xmlDoc.SelectSingleNode("DATABASE/VIEW[" & viewloopcount & "]/SQLSCRIPT")
                     NodeListSQLscript = xmlDoc.SelectNodes("DATABASE/VIEW[" & viewloopcount & "]/SQLSCRIPT")
 
                     ' Each SQLSCRIPT becomes its own paragraph. InnerText joins all text inside
@@ -510,7 +504,6 @@ Public Class pdfgen
                     Dim table6 As Table
                     Dim nodeList6 As XmlNodeList
                     Dim nodeInside6 As XmlNode
-                    nodeInside6 = xmlDoc.SelectSingleNode("/DATABASE/VIEW[" & viewloopcount & "]/COLUMN ")
                     ' The trailing space in the path is ignored by XPath. COLUMN elements under a
                     ' VIEW list the table and column it depends on.
                     nodeList6 = xmlDoc.SelectNodes("DATABASE/VIEW[" & viewloopcount & "]/COLUMN ")
@@ -568,7 +561,6 @@ Public Class pdfgen
                     Dim NodeListSQLscript As XmlNodeList
                     Dim SQLscriptnode As XmlNode
 
-                    SQLscriptnode = xmlDoc.SelectSingleNode("/DATABASE/STOREDPROCEDURE[" & SPloopcount & "]/SQLSCRIPT")
                     NodeListSQLscript = xmlDoc.SelectNodes("DATABASE/STOREDPROCEDURE[" & SPloopcount & "]/SQLSCRIPT")
                     ' Each SQLSCRIPT under the procedure is printed as a separate paragraph.
                     For Each SQLscriptnode In NodeListSQLscript
@@ -578,7 +570,6 @@ Public Class pdfgen
                     Dim table7 As Table
                     Dim nodeList7 As XmlNodeList
                     Dim nodeInside7 As XmlNode
-                    nodeInside7 = xmlDoc.SelectSingleNode("/DATABASE/STOREDPROCEDURE[" & SPloopcount & "]/COLUMN ")
                     nodeList7 = xmlDoc.SelectNodes("DATABASE/STOREDPROCEDURE[" & SPloopcount & "]/COLUMN ")
 
                     ' Five columns. Header order must match the cell order in the loop below:
